@@ -92,6 +92,7 @@ Namespace MySqlServer
             Do While Not P.HasExited
 
             Loop
+            P.Dispose()
             ' The output file is decoded with the system's default ANSI code page.
             Dim Resault As String = IO.File.ReadAllText(ResFile, System.Text.Encoding.Default).Trim
 
