@@ -9,23 +9,23 @@ CREATE TABLE DataBaseSetting (
 GO
 CREATE PROCEDURE stpcreatedatabasesetting @keyname NVARCHAR(255), @keyvalue NVARCHAR(4000), @userid INT
 AS
-    UPDATE DataBaseSetting SET KeyValue = @keyvalue WHERE UserId = @userid AND KeyName = @keyname
+    UPDATE DataBaseSetting SET SettingValue = @keyvalue WHERE SettingUserId = @userid AND SettingKey = @keyname
     IF @@ROWCOUNT = 0
-        INSERT INTO DataBaseSetting (UserId, KeyName, KeyValue) VALUES (@userid, @keyname, @keyvalue)
+        INSERT INTO DataBaseSetting (SettingUserId, SettingKey, SettingValue) VALUES (@userid, @keyname, @keyvalue)
 GO
 CREATE PROCEDURE stpGetdatabasesetting @keyname NVARCHAR(255), @userid INT, @keyvalue NVARCHAR(4000) OUTPUT
 AS
     SET @keyvalue = NULL
-    SELECT @keyvalue = KeyValue FROM DataBaseSetting WHERE UserId = @userid AND KeyName = @keyname
+    SELECT @keyvalue = SettingValue FROM DataBaseSetting WHERE SettingUserId = @userid AND SettingKey = @keyname
 GO
 CREATE PROCEDURE STPDeleteDataBaseSetting @Pattern NVARCHAR(255), @UserId INT
 AS
-    DELETE FROM DataBaseSetting WHERE UserId = @UserId AND KeyName LIKE @Pattern
+    DELETE FROM DataBaseSetting WHERE SettingUserId = @UserId AND SettingKey LIKE @Pattern
 GO
 CREATE PROCEDURE STPCopyDataBaseSettingGroup @Pattern NVARCHAR(255), @FromUserId INT, @ToUserId INT
 AS
-    DELETE FROM DataBaseSetting WHERE UserId = @ToUserId AND KeyName IN
-        (SELECT KeyName FROM DataBaseSetting WHERE UserId = @FromUserId AND KeyName LIKE @Pattern)
-    INSERT INTO DataBaseSetting (UserId, KeyName, KeyValue)
-        SELECT @ToUserId, KeyName, KeyValue FROM DataBaseSetting WHERE UserId = @FromUserId AND KeyName LIKE @Pattern
+    DELETE FROM DataBaseSetting WHERE SettingUserId = @ToUserId AND SettingKey IN
+        (SELECT SettingKey FROM DataBaseSetting WHERE SettingUserId = @FromUserId AND SettingKey LIKE @Pattern)
+    INSERT INTO DataBaseSetting (SettingUserId, SettingKey, SettingValue)
+        SELECT @ToUserId, SettingKey, SettingValue FROM DataBaseSetting WHERE SettingUserId = @FromUserId AND SettingKey LIKE @Pattern
 GO
