@@ -6,10 +6,9 @@ Public Module TestSupport
     ''' <summary>
     ''' Connects to the database stand-in as the program does, from its App.config.
     ''' </summary>
-    Public Function Connect() As MyConnection
+    Public Sub Connect()
         MyConnection.R_CurrentConnection = New MyConnection(Configuration.ConfigurationManager.ConnectionStrings("PelvaVel").ConnectionString, "MySqlConnector")
-        Return MyConnection.R_CurrentConnection
-    End Function
+    End Sub
 
     Public Function NewFolder() As String
         Dim Folder As String = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())
