@@ -19,7 +19,7 @@ Namespace MySqlServer
         End Sub
         Public Function Update() As Boolean
             Try
-                Dim AllResales As New Collection
+                Dim AllResaults As New Collection
 
                 Dim AllFiles As String() = System.IO.Directory.GetFiles(ScrPath, "*.sql")
                 ' There is one slot per .sql file. A slot is left at 0 when its file name is not a
@@ -53,13 +53,13 @@ Namespace MySqlServer
                         If ScriptResault <> "" And Not ScriptResault.ToLower.StartsWith("script ignored") Then
                             Dim CurResault As ScriptRunningResault = New ScriptRunningResault(FileScript, ScriptResault)
                             CheckResault(CurResault)
-                            AllResales.Add(CurResault)
+                            AllResaults.Add(CurResault)
                         End If
                     End If
                 Next
-                If AllResales.Count > 0 Then
+                If AllResaults.Count > 0 Then
                     MyMsg.MyMsgBox(String.Format(My.Resources.MsgUploadSuccessforScriptsButSomeErrors, Count.ToString), MsgBoxStyle.OkOnly, "", Nothing)
-                    SqlUpdateLog.CustomShow(AllResales)
+                    SqlUpdateLog.CustomShow(AllResaults)
                 Else
                     MyMsg.MyMsgBox(String.Format(My.Resources.MsgUploadSuccessforScripts, Count.ToString), MsgBoxStyle.OkOnly, "", Nothing)
                 End If
