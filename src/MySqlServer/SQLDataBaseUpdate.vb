@@ -23,25 +23,25 @@ Namespace MySqlServer
 
                 Dim AllFiles As String() = System.IO.Directory.GetFiles(ScrPath, "*.sql")
                 ' There is one slot per .sql file. A slot is left at 0 when its file name is not a
-                ' positive number, and 0 sorts first and is skipped by Index > 0.
-                Dim VFiles(AllFiles.GetUpperBound(0)) As Int16
+                ' positive number, and 0 sorts first and is skipped by ScriptNumber > 0.
+                Dim ScriptNumbers(AllFiles.GetUpperBound(0)) As Int16
                 Dim FileCount As Int16 = 0
                 For Each F As String In AllFiles
                     ' Val reads the leading number, so "12" gives 12 and "readme" gives 0. A
                     ' number above 32767 makes CShort throw, which ends the update through the
                     ' Catch.
                     If Val(System.IO.Path.GetFileNameWithoutExtension(F)) > 0 Then
-                        VFiles(FileCount) = CShort(Val(System.IO.Path.GetFileNameWithoutExtension(F)))
+                        ScriptNumbers(FileCount) = CShort(Val(System.IO.Path.GetFileNameWithoutExtension(F)))
                     End If
                     FileCount += 1
                 Next
                 ' Sorting numerically makes 2.sql run before 10.sql.
-                Array.Sort(VFiles)
-                If VFiles.Length = 0 Then Return True
+                Array.Sort(ScriptNumbers)
+                If ScriptNumbers.Length = 0 Then Return True
                 Dim Count As Integer = 0
-                For Each Index As Integer In VFiles
-                    If Index > 0 Then
-                        Dim FileScript As String = Index.ToString & ".sql"
+                For Each ScriptNumber As Integer In ScriptNumbers
+                    If ScriptNumber > 0 Then
+                        Dim FileScript As String = ScriptNumber.ToString & ".sql"
                         Dim ScriptResault As String = RunSql(ScrPath, FileScript)
                         ' This may throw and stop the remaining scripts: on a critical message, or
                         ' when the user declines a warning. The method then returns False. An
