@@ -89,8 +89,7 @@ Public Class MySetting
         If IO.File.Exists(FilePath) Then
             Return IO.File.ReadAllLines(FilePath)
         End If
-        Dim NoLines(-1) As String
-        Return NoLines
+        Return New String() {}
     End Function
 #End Region
 #Region "Delete Setting"
@@ -153,7 +152,6 @@ Public Class MySetting
     End Function
     Public Overloads Shared Function SqlGetSetting(ByVal Key As String, Optional ByVal DefaultValue As Object = Nothing, Optional ByVal Type As SettingType = SettingType.User, Optional ByVal OldKey As String = Nothing) As Object
         Dim V As Object
-        Dim UserId = UIDSetting(Type)
         ' When OldKey is given, the value is migrated from OldKey to Key instead of being read
         ' directly.
         If OldKey IsNot Nothing Then ' for any changes in some settings
@@ -162,7 +160,7 @@ Public Class MySetting
         Dim Command As New CustomCommand("stpGetdatabasesetting")
         With Command
             .Parameters("keyname", LCase(Key), _
-                        "userid", UserId)
+                        "userid", UIDSetting(Type))
             ' The output parameter holds at most 4000 characters.
             .Parameter("Keyvalue", "", 4000, ParameterDirection.Output)
             .Execute(False)

@@ -94,9 +94,7 @@ Namespace MySqlServer
             Loop
             P.Dispose()
             ' The output file is decoded with the system's default ANSI code page.
-            Dim Resault As String = IO.File.ReadAllText(ResFile, System.Text.Encoding.Default).Trim
-
-            Return Resault
+            Return IO.File.ReadAllText(ResFile, System.Text.Encoding.Default).Trim
         End Function
 
         Private Sub CheckResault(ByVal R As ScriptRunningResault)
