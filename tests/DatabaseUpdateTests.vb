@@ -6,7 +6,7 @@ Public Class DatabaseUpdateTests
 
     Public Sub New()
         Connect()
-        MySetting.SqlDeleteSetting("j7.%", MySetting.SettingType.Program)
+        MySetting.SqlDeleteSetting("update.%", MySetting.SettingType.Program)
     End Sub
 
     ''' <summary>
@@ -42,10 +42,10 @@ Public Class DatabaseUpdateTests
     <Fact>
     Public Sub RunsNumberedScriptsInNumericOrder()
         Assert.True(RunUpdate(DialogResult.OK,
-                              "10.sql", "UPDATE DataBaseSetting SET SettingValue = SettingValue || ',10' WHERE SettingKey = 'j7.order';",
-                              "2.sql", "CALL stpcreatedatabasesetting('j7.order', '2', 0);",
-                              "notes.sql", "CALL stpcreatedatabasesetting('j7.order', 'notes', 0);"))
-        Assert.Equal("2,10", MySetting.SqlGetSetting("j7.order", Nothing, MySetting.SettingType.Program))
+                              "10.sql", "UPDATE DataBaseSetting SET SettingValue = SettingValue || ',10' WHERE SettingKey = 'update.order';",
+                              "2.sql", "CALL stpcreatedatabasesetting('update.order', '2', 0);",
+                              "notes.sql", "CALL stpcreatedatabasesetting('update.order', 'notes', 0);"))
+        Assert.Equal("2,10", MySetting.SqlGetSetting("update.order", Nothing, MySetting.SettingType.Program))
         Assert.Equal(1, Boxes)
         Assert.Empty(Logged)
     End Sub
@@ -54,8 +54,8 @@ Public Class DatabaseUpdateTests
     Public Sub CriticalOutputStopsTheUpdate()
         Assert.False(RunUpdate(DialogResult.OK,
                                "1.sql", "SELECT 'ERROR:CRITICALThe database is too old.';",
-                               "2.sql", "CALL stpcreatedatabasesetting('j7.ran', '2', 0);"))
-        Assert.Null(MySetting.SqlGetSetting("j7.ran", Nothing, MySetting.SettingType.Program))
+                               "2.sql", "CALL stpcreatedatabasesetting('update.ran', '2', 0);"))
+        Assert.Null(MySetting.SqlGetSetting("update.ran", Nothing, MySetting.SettingType.Program))
         Assert.Equal(1, Boxes)
     End Sub
 
@@ -65,8 +65,8 @@ Public Class DatabaseUpdateTests
     Public Sub WarningOutputAsksWhetherToGoOn(ByVal Answer As DialogResult, ByVal Result As Boolean, ByVal Ran As String, ByVal BoxCount As Integer)
         Assert.Equal(Result, RunUpdate(Answer,
                                        "1.sql", "SELECT 'ERROR:WARNINGGo on?';",
-                                       "2.sql", "CALL stpcreatedatabasesetting('j7.ran', '2', 0);"))
-        Assert.Equal(Ran, MySetting.SqlGetSetting("j7.ran", Nothing, MySetting.SettingType.Program))
+                                       "2.sql", "CALL stpcreatedatabasesetting('update.ran', '2', 0);"))
+        Assert.Equal(Ran, MySetting.SqlGetSetting("update.ran", Nothing, MySetting.SettingType.Program))
         Assert.Equal(BoxCount, Boxes)
         Assert.Empty(Logged)
     End Sub
@@ -76,7 +76,7 @@ Public Class DatabaseUpdateTests
         Assert.True(RunUpdate(DialogResult.OK,
                               "1.sql", "INSERT INTO NoSuchTable VALUES (1);",
                               "2.sql", "CREATE TABLE DataBaseSetting (Id INT);",
-                              "3.sql", "CALL stpcreatedatabasesetting('j7.ran', '3', 0);",
+                              "3.sql", "CALL stpcreatedatabasesetting('update.ran', '3', 0);",
                               "4.sql", "SELECT 'Script ignored: already done';"))
         Assert.Equal(2, Logged.Count)
         Assert.StartsWith("1.sql|WARNING|Msg 1146, Level 16", Logged(0))
